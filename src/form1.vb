@@ -210,6 +210,9 @@ Public Class M16C
                         result = False
                         Exit For
                     End If
+                Else
+                    result = False
+                    Exit For
                 End If
                 ' Net +1 per sent page. Maximum is the page count + 1, so the +2 on the last of N
                 ' pages reaches N + 1 and stays within range.

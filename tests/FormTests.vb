@@ -79,6 +79,10 @@ Public Class FormTests
         Assert.Equal(expected, IO.File.ReadAllLines(log).Skip(before))
         Assert.True(form.Enabled)
         Assert.False(form.pbar.Visible)
+
+        ' A page that gets no answer fails the write.
+        sio.COMM = "/dev/ttyUSB-none"
+        Assert.False(cpu.FlashProgram(&H80000, form.txtFlash, form.pbar))
         form.Close()
     End Sub
 End Class
