@@ -51,7 +51,7 @@ Public Class Form1
         'MCUとの接続
         If SioSendData("AL", 500) <> "OK" Then Exit Do
         If SioSendData("AL~WHO", 500) <> "DJ-X11" Then Exit Do
-        cpu.FlashConnect()
+        If cpu.FlashConnect() = False Then Exit Do
 
         '全消去
         txtFlash.Text = "Erase"
@@ -222,7 +222,7 @@ Public Class M16C
                 Thread.Sleep(20)
             End If
         Next
-        pbar.Maximum = GetWriteCount(lngStartAdr, (ADR_TOP + (1024 * 507))) - 1
+        pbar.Maximum = Math.Max(GetWriteCount(lngStartAdr, (ADR_TOP + (1024 * 507))) - 1, 0)
 
         SioClose()
         Return result
