@@ -131,14 +131,14 @@ Public Class M16C
 
     'チェックサムの取得
     Public Function GetCS(ByVal adrStart As Long, ByVal adrEnd As Long) As Long
-        Dim ix As Long = 0
+        Dim cs As Long = 0
         Dim a As Long
 
         ' Both ends of the range are included in the sum.
         For a = adrStart To adrEnd
-            ix = ix + intRom(a)
+            cs = cs + intRom(a)
         Next
-        Return ix
+        Return cs
 
     End Function
 
@@ -447,7 +447,7 @@ Public Class M16C
     '   状態(0:読み込み成功/1:不正な行/2:S1,S3レコード/3:その他のレコード)
     Function SetMotData(ByVal strLine As String) As Integer
         Dim w As String = ""
-        Dim adr As Long, strAdr As String
+        Dim adr As Long, strByteCount As String
         Dim dat As Integer
         Dim recType As Integer
         Dim rByteCount As Long
@@ -468,8 +468,8 @@ Public Class M16C
         End Select
 
         'バイト数取得
-        strAdr = Mid(strLine, 3, 2)
-        rByteCount = Val("&H" & strAdr)
+        strByteCount = Mid(strLine, 3, 2)
+        rByteCount = Val("&H" & strByteCount)
 
         'ターゲットアドレス取得
         Select Case recType
