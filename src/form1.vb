@@ -498,7 +498,7 @@ Public Class M16C
         For ix = indexAdrS To indexAdrE Step 2
             w = Mid(strLine, ix, 2)
             dat = Val("&H" & w)
-            intRom(adr) = CType(dat, Byte)
+            intRom(adr) = dat
             '次の書き込みアドレスへ移動
             adr += 1
         Next
