@@ -443,7 +443,7 @@ Public Class M16C
 
     End Function
 
-    'ROMイメージへのMotolora S-Recordのセット
+    'ROMイメージへのMotorola S-Recordのセット
     '   状態(0:読み込み成功/1:不正な行/2:S1,S3レコード/3:その他のレコード)
     Function SetMotData(ByVal strLine As String) As Integer
         Dim w As String = ""
@@ -451,8 +451,8 @@ Public Class M16C
         Dim dat As Integer
         Dim recType As Integer
         Dim rByteCount As Long
-        Dim indexAdrS As Long       'Mot s-Recoad データ開始アドレス
-        Dim indexAdrE As Long       'Mot s-Recoad データ終了アドレス
+        Dim indexAdrS As Long       'Mot S-Record データ開始アドレス
+        Dim indexAdrE As Long       'Mot S-Record データ終了アドレス
         Dim ix As Long
 
         'ファイルの妥当性検査
